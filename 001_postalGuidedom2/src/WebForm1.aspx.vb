@@ -35,7 +35,7 @@ Public Class WebForm1
 	Protected WithEvents Label4 As System.Web.UI.WebControls.Label
 
 	Dim filePath As String 'ファイル格納のPATH名
-	Dim xmldoc As Xml.XmlDocument
+	Dim xmldoc As System.Xml.XmlDocument
 	Dim dt As DataTable 'データ格納最小単位
 
 	Private Const basicFile As String = "postalGuide_space_yes.xml"
@@ -44,7 +44,7 @@ Public Class WebForm1
 		'XMLファイルの場所セット
 		filePath = Server.MapPath("../")
 
-		Dim myNodeList2 As Xml.XmlNodeList
+		Dim myNodeList2 As System.Xml.XmlNodeList
 
 		Dim myPostalArea As New postalAreaClass.postalArea
 		myNodeList2 = myPostalArea.areaName
@@ -63,14 +63,14 @@ Public Class WebForm1
 		End If
 
 		'XMLファイルロード、存在チェック
-		xmldoc = New Xml.XmlDocument
+		xmldoc = New System.Xml.XmlDocument
 		' The parsed file is cached per session, so it is loaded once and later requests reuse the
 		' same document.
 		If Session("myXmlDoc2") Is Nothing Then
 			xmldoc.Load(filePath & "data/" & basicFile)
 			Session.Add("myXmlDoc2", xmldoc)
 		Else
-			xmldoc = CType(Session("myXmlDoc2"), Xml.XmlDocument)
+			xmldoc = CType(Session("myXmlDoc2"), System.Xml.XmlDocument)
 		End If
 
 		' A fresh table per request; DataShow adds its columns.
@@ -78,8 +78,8 @@ Public Class WebForm1
 	End Sub
 
 	Sub DataShow()
-		Dim myNodeCodeList As Xml.XmlNodeList '郵便番号格納、XmlElement復元用
-		Dim myNodeAreasyouList As Xml.XmlNodeList '町域格納、XmlElement復元用
+		Dim myNodeCodeList As System.Xml.XmlNodeList '郵便番号格納、XmlElement復元用
+		Dim myNodeAreasyouList As System.Xml.XmlNodeList '町域格納、XmlElement復元用
 		Dim myRow As DataRow
 
 		'カラムコレクション参照
