@@ -1,0 +1,1 @@
+<%@ Application Codebehind="src/Global.asax.vb" Inherits="postalGuide_dom2_2.Global" %>

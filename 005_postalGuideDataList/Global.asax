@@ -1,0 +1,1 @@
+<%@ Application Codebehind="src/Global.asax.vb" Inherits="postalGuide_DataList.Global" %>

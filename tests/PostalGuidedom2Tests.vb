@@ -1,0 +1,69 @@
+Imports System.Text.RegularExpressions
+Imports System.Xml.Linq
+Imports Xunit
+
+''' <summary>The postal search of part 001 over its prefecture list from part 003.</summary>
+<Collection("site")>
+Public Class PostalGuidedom2Tests
+    Private Const Page As String = "/postalGuidedom2/src/WebForm1.aspx"
+    Private ReadOnly site As Site
+
+    Public Sub New(site As Site)
+        Me.site = site
+    End Sub
+
+    <Fact>
+    Public Sub ListHoldsThePlaceholderThenThePrefecturesOfTheAreaFile()
+        Dim client As New FormClient(site, Page)
+        Dim area = XDocument.Load(IO.Path.Combine(Site.Root, "data", "postalGuideArea.xml"))
+        Dim expected = {"都道府県選択"}.Concat(area.Root.Elements("都道府県").Select(Function(e) e.Value)).ToArray()
+
+        Assert.Equal(48, expected.Length)
+        Assert.Equal(expected, Regex.Matches(client.Html, "<option[^>]*>([^<]*)</option>").Select(Function(m) m.Groups(1).Value))
+        Assert.False(client.SearchEnabled())
+    End Sub
+
+    <Fact>
+    Public Sub SearchShowsTenRowsAPageWithCountAndFooterAndThePagerGoesOn()
+        Dim client As New FormClient(site, Page)
+        client.Search("東京都", "千代田区")
+
+        Assert.Equal("該当データ件数は=20件です。", client.Label("Label7"))
+        Assert.Equal({"千代田 100-0001", "皇居外苑 100-0002", "大手町 100-0004", "丸の内 100-0005", "有楽町 100-0006",
+                      "霞が関 100-0013", "永田町 100-0014", "神田小川町 101-0052", "神田神保町 101-0051", "神田駿河台 101-0062"},
+                     client.Rows())
+        Assert.Equal("1/2", client.Footer())
+
+        client.NextPage()
+        Dim rows = client.Rows()
+        Assert.Equal(10, rows.Length)
+        Assert.Equal("西神田 101-0065", rows.First())
+        Assert.Equal("二番町 102-0084", rows.Last())
+        Assert.Equal("2/2", client.Footer())
+    End Sub
+
+    <Fact>
+    Public Sub TownPartKeepsTheTownsThatContainIt()
+        Dim client As New FormClient(site, Page)
+        client.Search("東京都", "千代田区", "神田")
+
+        Assert.Equal("該当データ件数は=4件です。", client.Label("Label7"))
+        Assert.Equal({"神田小川町 101-0052", "神田神保町 101-0051", "神田駿河台 101-0062", "西神田 101-0065"}, client.Rows())
+    End Sub
+
+    <Fact>
+    Public Sub ChoosingThePlaceholderAgainDisablesTheSearch()
+        Dim client As New FormClient(site, Page)
+        client.Choose("東京都")
+        Assert.True(client.SearchEnabled())
+
+        client.Choose("都道府県選択")
+        Assert.False(client.SearchEnabled())
+    End Sub
+
+    <Fact>
+    Public Sub NoMatchAnswersOnlyTheMessage()
+        Dim client As New FormClient(site, Page)
+        Assert.Equal("該当ありません！", client.Search("東京都", "千代田区", "存在しない町"))
+    End Sub
+End Class
