@@ -238,8 +238,8 @@ Public Class WebForm1
 
 
     Private Sub DataGrid1_ItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles DataGrid1.ItemDataBound
-        ' Datagridの行がデータを含む場合
-        If e.Item.ItemType = ListItemType.Item Then
+        ' Datagridのフッター行の場合
+        If e.Item.ItemType = ListItemType.Footer Then
 
             ' 1列目にページ数を設定するのはここ！
             e.Item.Cells(1).Text = CStr(DataGrid1.CurrentPageIndex + 1) & _
