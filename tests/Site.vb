@@ -75,8 +75,17 @@ Public Class FormClient
 
     Public Sub New(site As Site, path As String)
         url = site.BaseUrl & path
-        Html = http.GetStringAsync(url).Result
+        Html = Read(http.GetAsync(url).Result)
     End Sub
+
+    ''' <summary>
+    ''' Reads the text in the charset that the response names, as a browser must where no markup
+    ''' names one; without it a browser falls back on a single-byte charset.
+    ''' </summary>
+    Private Shared Function Read(response As HttpResponseMessage) As String
+        Dim charset = If(response.Content.Headers.ContentType.CharSet, "iso-8859-1")
+        Return Text.Encoding.GetEncoding(charset).GetString(response.Content.ReadAsByteArrayAsync().Result)
+    End Function
 
     ''' <summary>Posts the form with these name and value pairs over the page's own fields.</summary>
     Public Function Post(ParamArray pairs As String()) As String
@@ -89,7 +98,7 @@ Public Class FormClient
         For i = 0 To pairs.Length - 1 Step 2
             form(pairs(i)) = pairs(i + 1)
         Next
-        Html = http.PostAsync(url, New FormUrlEncodedContent(form)).Result.Content.ReadAsStringAsync().Result
+        Html = Read(http.PostAsync(url, New FormUrlEncodedContent(form)).Result)
         Return Html
     End Function
 

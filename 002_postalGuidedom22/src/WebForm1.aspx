@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Codebehind="WebForm1.aspx.vb" Inherits="postalGuide_dom2_2.WebForm1" %>
+<%@ Page ContentType="text/html; charset=utf-8" AutoEventWireup="false" Codebehind="WebForm1.aspx.vb" Inherits="postalGuide_dom2_2.WebForm1" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8"><title>郵便番号検索</title></head>

@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Codebehind="Find_Blog.aspx.vb" Inherits="netMenu2003.WebForm1" %>
+<%@ Page ContentType="text/html; charset=utf-8" AutoEventWireup="false" Codebehind="Find_Blog.aspx.vb" Inherits="netMenu2003.WebForm1" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8"><title>メニュー</title></head>
