@@ -16,14 +16,7 @@ Public Class PostalGuidedom22Tests
         client.Search("東京都", "千代田区")
 
         Assert.Equal("該当データ件数は=20件です。", client.Label("Label7"))
-        Assert.Equal({"千代田 100-0001", "皇居外苑 100-0002", "大手町 100-0004", "丸の内 100-0005", "有楽町 100-0006",
-                      "霞が関 100-0013", "永田町 100-0014", "神田小川町 101-0052", "神田神保町 101-0051", "神田駿河台 101-0062"},
-                     client.Rows())
-        Assert.Equal("1/2", client.Footer())
-
-        client.NextPage()
-        Assert.Equal("西神田 101-0065", client.Rows().First())
-        Assert.Equal("2/2", client.Footer())
+        PostalGuidedom2Tests.AssertTwoPagesOfChiyoda(client)
     End Sub
 
     <Fact>

@@ -29,6 +29,14 @@ Public Class PostalGuidedom2Tests
         client.Search("東京都", "千代田区")
 
         Assert.Equal("該当データ件数は=20件です。", client.Label("Label7"))
+        AssertTwoPagesOfChiyoda(client)
+    End Sub
+
+    ''' <summary>
+    ''' The grid after a search for 千代田区 without a town: ten rows with their codes and the footer
+    ''' 1/2, then through the pager the other ten and 2/2.
+    ''' </summary>
+    Friend Shared Sub AssertTwoPagesOfChiyoda(client As FormClient)
         Assert.Equal({"千代田 100-0001", "皇居外苑 100-0002", "大手町 100-0004", "丸の内 100-0005", "有楽町 100-0006",
                       "霞が関 100-0013", "永田町 100-0014", "神田小川町 101-0052", "神田神保町 101-0051", "神田駿河台 101-0062"},
                      client.Rows())
