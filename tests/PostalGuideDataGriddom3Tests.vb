@@ -23,6 +23,16 @@ Public Class PostalGuideDataGriddom3Tests
     End Sub
 
     <Fact>
+    Public Sub UnknownCityAfterASearchLeavesNoResults()
+        Dim client As New FormClient(site, Page)
+        client.Search("東京都", "中央区")
+        client.Post("TextBox1", "存在しない市", "Textbox2", "", "Button1", "検索")
+
+        Assert.Contains("<span id=""Label6""></span>", client.Html)
+        Assert.Contains("<span id=""Label4""></span>", client.Html)
+    End Sub
+
+    <Fact>
     Public Sub KnownCityWithoutTheTownAnswersOnlyTheMessage()
         Assert.Equal("該当ありません！", New FormClient(site, Page).Search("東京都", "中央区", "存在しない町"))
     End Sub

@@ -51,6 +51,18 @@ Public Class PostalGuidedom2Tests
     End Sub
 
     <Fact>
+    Public Sub NewSearchFromALaterPageStartsOnPageOne()
+        Dim client As New FormClient(site, Page)
+        client.Search("東京都", "千代田区")
+        client.NextPage()
+        client.Post("TextBox1", "中央区", "Textbox2", "", "Button1", "検索")
+
+        Assert.Equal("該当データ件数は=7件です。", client.Label("Label7"))
+        Assert.Equal(7, client.Rows().Length)
+        Assert.Equal("1/1", client.Footer())
+    End Sub
+
+    <Fact>
     Public Sub TownPartKeepsTheTownsThatContainIt()
         Dim client As New FormClient(site, Page)
         client.Search("東京都", "千代田区", "神田")

@@ -195,6 +195,8 @@ Public Class WebForm1
 		Me.ViewState("selectCity") = TextBox1.Text
 		Me.ViewState("selectArea") = Textbox2.Text
 
+		'新しい検索は1ページ目から
+		DataGrid1.CurrentPageIndex = 0
 		DataShow()
 	End Sub
 

@@ -114,6 +114,9 @@ Public Class WebForm1
 		newXmlDoc = New XmlDocument
 		strArea = New System.Text.StringBuilder
 		br = String.Empty
+		'前回の検索結果をクリア
+		Me.Label6.Text = String.Empty
+		Me.Label4.Text = String.Empty
 
 		'条件に合致するデータ存在時、テキスト部分を取得し、格納
 		If Not selectData Is Nothing Then
