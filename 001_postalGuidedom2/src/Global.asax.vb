@@ -68,7 +68,7 @@ Public Class [Global]
 	Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
 		' アプリケーションの終了時
 
-		Session.Abandon() 'セッションを破棄する
+		If Not Context Is Nothing AndAlso Not Context.Session Is Nothing Then Session.Abandon() 'セッションを破棄する
 
 	End Sub
 

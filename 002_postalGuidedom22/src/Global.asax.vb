@@ -66,7 +66,7 @@ Public Class [Global]
 
     Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
         ' アプリケーションの終わりに発生します
-        Session.Abandon()
+        If Not Context Is Nothing AndAlso Not Context.Session Is Nothing Then Session.Abandon()
 
     End Sub
 

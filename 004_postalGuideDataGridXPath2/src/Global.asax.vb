@@ -61,7 +61,7 @@ Public Class [Global]
 
 	Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
 		' Fires when the application ends
-		Session.Abandon()
+		If Not Context Is Nothing AndAlso Not Context.Session Is Nothing Then Session.Abandon()
 	End Sub
 
 End Class
