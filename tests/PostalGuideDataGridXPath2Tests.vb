@@ -20,14 +20,7 @@ Public Class PostalGuideDataGridXPath2Tests
 
     <Fact>
     Public Sub NewSearchAfterPagingStartsOnTheFirstPage()
-        Dim client As New FormClient(site, Page)
-        client.Search("東京都", "千代田区")
-        client.NextPage()
-
-        client.Post("TextBox1", "中央区", "Button1", "検索")
-        Assert.Equal({"京橋 104-0031", "築地 104-0045", "佃 104-0051", "月島 104-0052", "晴海 104-0053", "勝どき 104-0054", "銀座 104-0061"},
-                     client.Rows())
-        Assert.Equal("1/1", client.Footer())
+        PostalGuidedom2Tests.AssertNewSearchFromPageTwoStartsOnPageOne(New FormClient(site, Page))
     End Sub
 
     <Fact>

@@ -53,12 +53,21 @@ Public Class PostalGuidedom2Tests
     <Fact>
     Public Sub NewSearchFromALaterPageStartsOnPageOne()
         Dim client As New FormClient(site, Page)
+        AssertNewSearchFromPageTwoStartsOnPageOne(client)
+        Assert.Equal("該当データ件数は=7件です。", client.Label("Label7"))
+    End Sub
+
+    ''' <summary>
+    ''' Searches 千代田区, goes to its second page, then searches 中央区: its seven towns stand on
+    ''' page 1/1.
+    ''' </summary>
+    Friend Shared Sub AssertNewSearchFromPageTwoStartsOnPageOne(client As FormClient)
         client.Search("東京都", "千代田区")
         client.NextPage()
-        client.Post("TextBox1", "中央区", "Textbox2", "", "Button1", "検索")
 
-        Assert.Equal("該当データ件数は=7件です。", client.Label("Label7"))
-        Assert.Equal(7, client.Rows().Length)
+        client.Post("TextBox1", "中央区", "Button1", "検索")
+        Assert.Equal({"京橋 104-0031", "築地 104-0045", "佃 104-0051", "月島 104-0052", "晴海 104-0053", "勝どき 104-0054", "銀座 104-0061"},
+                     client.Rows())
         Assert.Equal("1/1", client.Footer())
     End Sub
 
