@@ -70,7 +70,7 @@ Public Class WebForm1
         ' The parsed document is kept per session, so the file is read once per session. The click
         ' and paging handlers run after Page_Load and rely on xmldoc being set here.
         If Session("xpathDoc4") Is Nothing Then               ' セッション変数「xpathDoc4」が空なら
-            xmldoc = New XPathDocument(filePath & "data/postalGuide_space_yes.xml")   ' XMLファイル読み込み
+            xmldoc = New XPathDocument(filePath & "data/" & basicFile)   ' XMLファイル読み込み
             Session.Add("xpathDoc4", xmldoc)                  ' セッション変数に格納
         Else
             xmldoc = Session("xpathDoc4")                      ' キャシュ取得
@@ -187,8 +187,8 @@ Public Class WebForm1
         If e.Item.ItemType = ListItemType.Footer Then          ' 文字列表記の場合
 
             ' Shows current/total pages, for example 3/5 on the third of five pages.
-            CType(e.Item, System.Web.UI.WebControls.TableRow).Cells(1).Text = (DataGrid1.CurrentPageIndex + 1).ToString & "/" & (DataGrid1.PageCount).ToString
-            CType(e.Item, System.Web.UI.WebControls.TableRow).Cells(1).Style("text-align") = "right"
+            e.Item.Cells(1).Text = (DataGrid1.CurrentPageIndex + 1).ToString & "/" & (DataGrid1.PageCount).ToString
+            e.Item.Cells(1).Style("text-align") = "right"
 
         End If
 
