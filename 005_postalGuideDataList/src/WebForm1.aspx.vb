@@ -88,18 +88,18 @@ Public Class WebForm1
 
     Public Sub DataShow()
         DataTableSchema()
-        Dim ss As String
+        Dim selectPref As String
         ' A criterion never set on an earlier postback becomes an empty literal.
-        ss = CType(ViewState("selectPref"), String)   ' ドロップダウンリストの現在の選択値
-        Dim s As String
-        s = CType(ViewState("selectCity"), String)
-        Dim sa As String
-        sa = CType(ViewState("selectArea"), String)
+        selectPref = CType(ViewState("selectPref"), String)   ' ドロップダウンリストの現在の選択値
+        Dim selectCity As String
+        selectCity = CType(ViewState("selectCity"), String)
+        Dim selectArea As String
+        selectArea = CType(ViewState("selectArea"), String)
 
         Dim nav As XPathNavigator = xmldoc.CreateNavigator()
 
         ' 式をコンパイル XPathExpression類は、コンパイルされたXPath式(XPathクラス)を表します
-        Dim expr As XPathExpression = nav.Compile("新郵便番号/データ[都道府県=" & XPathLiteral(ss) & "][市郡町村=" & XPathLiteral(s) & "][町域=contains(町域," & XPathLiteral(sa) & ")]/町域")
+        Dim expr As XPathExpression = nav.Compile("新郵便番号/データ[都道府県=" & XPathLiteral(selectPref) & "][市郡町村=" & XPathLiteral(selectCity) & "][町域=contains(町域," & XPathLiteral(selectArea) & ")]/町域")
 
         ' 上記の式を含む新しいiterator(反復)を生成
         Dim iterator As XPathNodeIterator = nav.Select(expr)
