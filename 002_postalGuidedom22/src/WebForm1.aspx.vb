@@ -101,7 +101,7 @@ Public Class WebForm1
 
         Dim row As DataRow
         Dim xmlDom As String
-        Dim i2 As Integer
+        Dim i As Integer
 
         Dim selectPref As String '選択された県名
         Dim selectCity As String '郡市名
@@ -133,26 +133,26 @@ Public Class WebForm1
             xmlDom = "<新郵便番号>" & xmlDomGet.OuterXml & "</新郵便番号>"
             newXmldoc.LoadXml(xmlDom)
 
-            Dim list2 As System.Xml.XmlNodeList
-            Dim list3 As System.Xml.XmlNodeList
+            Dim areaNameList As System.Xml.XmlNodeList
+            Dim postalCodeList As System.Xml.XmlNodeList
 
             '町域名と郵便番号を別々の配列に入れる
-            list2 = newXmldoc.SelectNodes("新郵便番号/市郡町村/町域[町域名=contains(町域名," + XPathLiteral(selectArea) + ")]/町域名")
-            ' Row i pairs list2(i) with list3(i). This holds only while each town has exactly one
-            ' name and one code.
-            list3 = newXmldoc.SelectNodes("新郵便番号/市郡町村/町域[町域名=contains(町域名," + XPathLiteral(selectArea) + ")]/郵便番号")
+            areaNameList = newXmldoc.SelectNodes("新郵便番号/市郡町村/町域[町域名=contains(町域名," + XPathLiteral(selectArea) + ")]/町域名")
+            ' Row i pairs areaNameList(i) with postalCodeList(i). This holds only while each town
+            ' has exactly one name and one code.
+            postalCodeList = newXmldoc.SelectNodes("新郵便番号/市郡町村/町域[町域名=contains(町域名," + XPathLiteral(selectArea) + ")]/郵便番号")
 
-            If list3.Count > 0 Then
+            If postalCodeList.Count > 0 Then
                 Label7.Visible = True
-                Label7.Text = "該当データ件数は=" & list3.Count & "件です。"
+                Label7.Text = "該当データ件数は=" & postalCodeList.Count & "件です。"
 
                 '該当する項目があればデータセットにキーを追加する
-                For i2 = 0 To list3.Count - 1
+                For i = 0 To postalCodeList.Count - 1
                     row = dt.NewRow()
-                    row(0) = list2.Item(i2).InnerText '町域
+                    row(0) = areaNameList.Item(i).InnerText '町域
                     ' A code must have at least seven characters or Substring throws. For example,
                     ' 1000001 becomes 100-0001.
-                    row(1) = String.Format("{0}-{1}", list3.Item(i2).InnerText.Substring(0, 3), list3.Item(i2).InnerText.Substring(3, 4)) '郵便番号 3桁-4桁にする
+                    row(1) = String.Format("{0}-{1}", postalCodeList.Item(i).InnerText.Substring(0, 3), postalCodeList.Item(i).InnerText.Substring(3, 4)) '郵便番号 3桁-4桁にする
                     dt.Rows.Add(row)
                 Next
 
