@@ -44,17 +44,17 @@ Public Class WebForm1
 		'XMLファイルの場所セット
 		filePath = Server.MapPath("../")
 
-		Dim myNodeList2 As System.Xml.XmlNodeList
+		Dim myNodePrefList As System.Xml.XmlNodeList
 
 		Dim myPostalArea As New postalAreaClass.postalArea
-		myNodeList2 = myPostalArea.areaName
+		myNodePrefList = myPostalArea.areaName
 
 		' On postback the list items are restored from view state.
 		If Not Page.IsPostBack Then
 			'都道府県名取得、Ddl格納
 			With DropDownList1
-				For i As Integer = 0 To myNodeList2.Count - 1
-					.Items.Add(myNodeList2(i).InnerText)
+				For i As Integer = 0 To myNodePrefList.Count - 1
+					.Items.Add(myNodePrefList(i).InnerText)
 				Next
 				' Index 0 is the placeholder, which the change handler treats as no prefecture and
 				' disables the search.
