@@ -21,9 +21,7 @@ namespace postalAreaClass{
 				// depends on which page calls this.
 				areaDoc.Load(filePath + "data/postalGuideArea.xml");
 				
-				XmlNodeList areaNodes;
-				areaNodes = areaDoc.SelectNodes("//都道府県");
-				return areaNodes;
+				return areaDoc.SelectNodes("//都道府県");
 
 			}
 
